@@ -106,6 +106,41 @@ Public MustInherit Class ProgramTest
         Return main.ListView.Items.Cast(Of ListViewItem).Single(Function(i) i.Text = text)
     End Function
 
+    ''' <summary>Types a path into a file dialog and presses its Open/Save button.</summary>
+    Protected Shared Function ChooseFile(ByVal path As String) As Action(Of Form)
+        Return Sub(f)
+                   f.Controls.OfType(Of ComboBox).First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = path
+                   DirectCast(f.AcceptButton, Button).PerformClick()
+               End Sub
+    End Function
+
+    ''' <summary>Runs the action while the user holds a key down ("ctrl", "shift") on the form.</summary>
+    Protected Shared Sub Holding(ByVal form As Form, ByVal key As String, ByVal action As Action)
+        Process.Start("xdotool", "windowfocus --sync " & form.Handle.ToInt64() & " keydown " & key).WaitForExit()
+        Pump(200)
+        Try
+            action()
+        Finally
+            Process.Start("xdotool", "keyup " & key).WaitForExit()
+            Pump(200)
+        End Try
+    End Sub
+
+    Protected Shared Function SidOf(ByVal user As String) As String
+        Dim query As New System.Management.SelectQuery("Win32_UserAccount", "Name='" & user & "'")
+        Return New System.Management.ManagementObjectSearcher(query).Get().Cast(Of System.Management.ManagementObject).Single().GetPropertyValue("SID").ToString()
+    End Function
+
+    ''' <summary>Writes into another user's hive file (NTUSER.DAT), loaded for the time of the action.</summary>
+    Protected Shared Sub SeedUser(ByVal user As String, ByVal action As Action(Of RegistryKey))
+        Initialize_User_Registry()
+        Assert.That(Load_User_Registry(SidOf(user), user), [Is].True)
+        Using hive As RegistryKey = Registry.Users.OpenSubKey(SidOf(user), True)
+            action(hive)
+        End Using
+        Assert.That(Unload_User_Registry(SidOf(user), user), [Is].True)
+    End Sub
+
     Protected Shared Sub SeedAddIn(ByVal hive As RegistryKey, ByVal program As String, ByVal progId As String, ByVal name As String, ByVal loadBehavior As Integer)
         Using key As RegistryKey = hive.CreateSubKey("Software\Microsoft\Office\" & program & "\Addins\" & progId)
             key.SetValue("FriendlyName", name)
