@@ -24,7 +24,9 @@ Public MustInherit Class ProgramTest
                 root.DeleteSubKeyTree(name)
             Next
         Next
-        Global.AddInManager.My.MySettings.Default.Reset()
+        For Each setting As Configuration.SettingsProperty In Global.AddInManager.My.MySettings.Default.Properties
+            Global.AddInManager.My.MySettings.Default(setting.Name) = setting.DefaultValue
+        Next
         File.Delete(Local(GetIniFile()))
         For Each user As String In {Environment.UserName, "daemon", "nobody"}
             Dim profile As String = Local(GetUserPath(user))
