@@ -293,7 +293,7 @@ Public Class frmSettings
         Me.ComboBoxSettings.Items.Clear()
         ' Each call refills the lists, so they are cleared first to avoid duplicate entries.
         Me.ComboBoxLanguage.Items.Clear()
-        Me.ComboBoxSettings.Items.Clear()
+        Me.ComboBoxSortOrder.Items.Clear()
         Me.ComboBoxDoubleClickAction.Items.Clear()
         ' The position of each item is the index that is stored. For example, settings 0 = user
         ' directory and 1 = program directory, and language 0 = German and 1 = English. Both

@@ -64,6 +64,8 @@ Public MustInherit Class ProgramTest
     Private Sub Ticker_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Ticker.Tick
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             If f.Modal AndAlso f.Visible AndAlso Handled.Add(f) Then
+                ' A dialog closed is answered anew when it is shown again.
+                AddHandler f.FormClosed, Sub() Handled.Remove(f)
                 Dim text As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                 Seen.Add(f.Text & ": " & If(text Is Nothing, f.Name, CStr(text.GetValue(f))))
                 If Replies.Count > 0 Then Replies.Dequeue()(f) Else f.DialogResult = DialogResult.Cancel
