@@ -643,8 +643,9 @@ End Sub
 
 ''' <summary>
 ''' Copies a list entry into the clean-up list with all its subitems and appends strReason as the
-''' last column. ForeColor is copied so the admin marking survives. On XP or later the source item
-''' must have a group, whose name is used as both key and header of the group created here.
+''' last column. ForeColor is copied so the admin marking survives, and the state and
+''' description for the properties. On XP or later the source item must have a group, whose name
+''' is used as both key and header of the group created here.
 ''' </summary>
 Private Sub AddItem(ByVal objListViewItem As ListViewItem, ByVal strReason As String)
 
@@ -671,6 +672,8 @@ Private Sub AddItem(ByVal objListViewItem As ListViewItem, ByVal strReason As St
         .SubItems.Add(strReason)
         If g_blnIsXPOrLater Then .Group = frmCleanUp.ListView.Groups(objListViewItem.Group.Name)
         .ForeColor = objListViewItem.ForeColor
+        .Checked = objListViewItem.Checked
+        .ToolTipText = objListViewItem.ToolTipText
     End With
 
 End Sub

@@ -68,7 +68,8 @@ Public MustInherit Class ProgramTest
                 AddHandler f.FormClosed, Sub() Handled.Remove(f)
                 Dim text As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                 Seen.Add(f.Text & ": " & If(text Is Nothing, f.Name, CStr(text.GetValue(f))))
-                If Replies.Count > 0 Then Replies.Dequeue()(f) Else f.DialogResult = DialogResult.Cancel
+                ' The reply runs after this tick, so that the dialogs it opens are answered too.
+                If Replies.Count > 0 Then f.BeginInvoke(Replies.Dequeue(), f) Else f.DialogResult = DialogResult.Cancel
             End If
         Next
     End Sub
