@@ -181,6 +181,9 @@ Private Sub ToolStripComboBoxUsers_SelectedIndexChanged(ByVal sender As System.O
 
     End If
 
+    ' The programs with add-ins are those of the new user's hive.
+    GetAddIns()
+
     ' Add-Ins auflisten
     ListAddIns()
 

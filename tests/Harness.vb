@@ -24,9 +24,11 @@ Public MustInherit Class ProgramTest
                 root.DeleteSubKeyTree(name)
             Next
         Next
-        For Each setting As Configuration.SettingsProperty In Global.AddInManager.My.MySettings.Default.Properties
-            Global.AddInManager.My.MySettings.Default(setting.Name) = setting.DefaultValue
+        ' No saved settings (user.config), as on a first start.
+        For Each f As String In Directory.GetFiles(Environment.GetEnvironmentVariable("HOME"), "user.config", SearchOption.AllDirectories)
+            File.Delete(f)
         Next
+        Global.AddInManager.My.MySettings.Default.Reload()
         File.Delete(Local(GetIniFile()))
         For Each user As String In {Environment.UserName, "daemon", "nobody"}
             Dim profile As String = Local(GetUserPath(user))

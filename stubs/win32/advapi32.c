@@ -84,11 +84,12 @@ EXPORT int OpenProcessToken(void *process, uint32_t access, void **token)
     if ((intptr_t)process != -1 && (intptr_t)process != (intptr_t)getpid())
         return fail(ERROR_INVALID_HANDLE);
     if (!token) return fail(ERROR_INVALID_PARAMETER);
-    for (i = 0; i < MAX_TOKENS && tokens[i].used; i++) ;
-    if (i == MAX_TOKENS) return fail(ERROR_TOO_MANY_OPEN_FILES);
     if (access & (GENERIC_ALL | MAXIMUM_ALLOWED)) access |= TOKEN_ALL_ACCESS;
     if (access & GENERIC_READ) access |= TOKEN_READ;
     if (access & GENERIC_WRITE) access |= TOKEN_WRITE;
+    /* There is no CloseHandle: a token with the same rights is handed out again. */
+    for (i = 0; i < MAX_TOKENS && tokens[i].used && tokens[i].access != access; i++) ;
+    if (i == MAX_TOKENS) return fail(ERROR_TOO_MANY_OPEN_FILES);
     tokens[i].used = 1;
     tokens[i].access = access;
     *token = TOKEN_HANDLE(i);
