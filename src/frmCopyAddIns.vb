@@ -316,9 +316,10 @@ Public Class frmCopyAddIns
                     ' current user registry key found - load selected user registry
 
                     ' remove HKEY_CURRENT_USER or HKEY_USERS from registry path
-                    If g_blnCurrentUser = False Then
-                        ' Everything up to and including the first backslash is dropped so the
-                        ' path can sit under the target SID. For example, "X\Software\Vendor"
+                    If g_blnCurrentUser = False And objListViewItemAddIns.ForeColor <> Color.Red Then
+                        ' Everything up to and including the first backslash (the SID of a user's
+                        ' entry; red ones have none) is dropped so the path can sit under the
+                        ' target SID. For example, "X\Software\Vendor"
                         ' becomes "Software\Vendor". A path with no backslash stays unchanged,
                         ' because IndexOf returns -1 and Substring(0) keeps it whole.
                         strRegistryPath = strRegistryPath.Substring(strRegistryPath.IndexOf("\") + 1)
@@ -339,9 +340,9 @@ Public Class frmCopyAddIns
                         Catch ex As Exception
                         End Try
                         If objUserRegKey Is Nothing Then
-                            ' need to create branch
+                            ' need to create branch, with the add-in's key in it
                             Try
-                                objUserRegKey = Microsoft.Win32.Registry.Users.CreateSubKey(strCurSID & "\" & strRegistryPath)
+                                objUserRegKey = Microsoft.Win32.Registry.Users.CreateSubKey(strCurSID & "\" & strRegistryPath & "\" & strRegistryKey)
                             Catch ex As Exception
                             End Try
                             If Not objUserRegKey Is Nothing Then

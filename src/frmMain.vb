@@ -503,7 +503,7 @@ Private Sub ToolStripButtonCopy_Click(ByVal sender As System.Object, ByVal e As 
     ' This second pass splits the same setting at ";". FindItemWithText also searches subitems and
     ' matches by prefix from index 0, so each stored value checks the first item whose text or
     ' subitem begins with it. A value with no match returns Nothing, and the resulting exception
-    ' is ignored.
+    ' is ignored. An empty value (nothing stored) would match the first item and is skipped.
     strUser = Split(GetSetting("SelectedUser", ""), ";")
 
     ' Ggf. eine Auswahl treffen, wenn gespeichert
@@ -511,7 +511,7 @@ Private Sub ToolStripButtonCopy_Click(ByVal sender As System.Object, ByVal e As 
         For intCounter = 0 To strUser.Length - 1
             strUserName = strUser(intCounter)
             Try
-                frmCopyAddIns.ListView.FindItemWithText(strUserName, True, 0).Checked = True
+                If strUserName <> "" Then frmCopyAddIns.ListView.FindItemWithText(strUserName, True, 0).Checked = True
             Catch ex As Exception
 
             End Try

@@ -168,8 +168,8 @@ Public Class frmSettings
     End Sub
 
     ''' <summary>
-    ''' The selected index is saved, but the new language comes from the current UI culture. de-DE
-    ''' switches to en-GB, and any other culture switches to de-DE.
+    ''' The selected index is saved and picks the new language: 1 (English) switches to en-GB, 0
+    ''' (German) to de-DE.
     ''' </summary>
     Private Sub ComboBoxLanguage_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBoxLanguage.SelectedIndexChanged
         ' Do only if events are not disabled
@@ -178,7 +178,7 @@ Public Class frmSettings
             SaveSetting("SettingsDialogLanguage", Me.ComboBoxLanguage.SelectedIndex.ToString())
 
             ' Switch language and show message
-            If Threading.Thread.CurrentThread.CurrentUICulture.Name = "de-DE" Then
+            If Me.ComboBoxLanguage.SelectedIndex = 1 Then
                 ' g_blnGerman must be set before SwitchLanguage, because InitializeSettingsForm
                 ' picks the texts by this flag.
                 g_blnGerman = False

@@ -66,8 +66,8 @@ Public MustInherit Class ProgramTest
     Private Sub Ticker_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Ticker.Tick
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             If f.Modal AndAlso f.Visible AndAlso Handled.Add(f) Then
-                ' A dialog closed is answered anew when it is shown again.
-                AddHandler f.FormClosed, Sub() Handled.Remove(f)
+                ' A dialog hidden is answered anew when it is shown again.
+                AddHandler f.VisibleChanged, Sub() If Not f.Visible Then Handled.Remove(f)
                 Dim text As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                 Seen.Add(f.Text & ": " & If(text Is Nothing, f.Name, CStr(text.GetValue(f))))
                 ' The reply runs after this tick, so that the dialogs it opens are answered too.
@@ -100,6 +100,10 @@ Public MustInherit Class ProgramTest
         Answer(Sub(f) DirectCast(f, frmInfo).ButtonAccept.PerformClick())
         Dim main As frmMain = Global.AddInManager.My.MyProject.Forms.frmMain
         main.Show()
+        For i As Integer = 1 To 100
+            If Seen.Count > 0 Then Exit For
+            Pump(50)
+        Next
         Pump()
         Return main
     End Function

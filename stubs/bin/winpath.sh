@@ -3,14 +3,15 @@
 # splits it, so every backslash is dropped ("/root/Desktop\Add-Ins.txt" arrives as
 # "/root/DesktopAdd-Ins.txt") and each space splits the path into words. winpath WORDS...
 # prints the existing path those words came from: the words joined by single spaces as they
-# are, with backslashes made slashes, or else found by walking the folders from / (or from .)
-# and matching each name (less its backslashes) against the front of what is left.
+# are, with backslashes made slashes, or else found by walking the folders from / (or from .,
+# then /, since a leading backslash is dropped too) and matching each name (less its
+# backslashes) against the front of what is left.
 winpath() {
     [ $# -gt 0 ] || return 1
     if [ -e "$*" ]; then printf '%s\n' "$*"; return 0; fi
     set -- "$(printf '%s' "$*" | tr '\\' /)"
     if [ -e "$1" ]; then printf '%s\n' "$1"; return 0; fi
-    case "$1" in /*) winpath_walk / "$1" ;; *) winpath_walk . "$1" ;; esac
+    case "$1" in /*) winpath_walk / "$1" ;; *) winpath_walk . "$1" || winpath_walk / "$1" ;; esac
 }
 
 winpath_walk() {    # $1: an existing folder, $2: what is left of the path
