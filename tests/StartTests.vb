@@ -49,4 +49,16 @@ Public Class StartTests
         Assert.That(main.IsDisposed, [Is].True)
     End Sub
 
+    <Test>
+    Public Sub J2_InfoButtonShowsTheTermsAgainAndWithCtrlComputerAndUser()
+        Dim main As frmMain = StartMain()
+        Answer(Sub(f) DirectCast(f, frmInfo).ButtonAccept.PerformClick())
+        main.ToolStripButtonInfo.PerformClick()
+        Holding(main, "ctrl", Sub() main.ToolStripButtonInfo.PerformClick())
+
+        Assert.That(Seen, [Is].EqualTo({"Terms of use: frmInfo", "Terms of use: frmInfo",
+            "Systeminformation: Computername: " & Environment.UserDomainName & vbCrLf & "Angemeldeter Benutzer: " & Environment.UserName}))
+        Assert.That(main.Visible, [Is].True)
+    End Sub
+
 End Class
