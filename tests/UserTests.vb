@@ -369,17 +369,36 @@ Public Class UserTests
     End Sub
 
     <Test>
-    Public Sub J20_UpdateAsksThenReportsTheAddressItCannotOpen()
-        Dim main As frmMain = Start()
-        Answer(Press(DialogResult.No))
-        main.ToolStripButtonUpdate.PerformClick()
-        Answer(Press(DialogResult.Yes), Press(DialogResult.OK))
-        main.ToolStripButtonUpdate.PerformClick()
-        Click(main.LinkLabel, New LinkLabelLinkClickedEventArgs(main.LinkLabel.Links(0)))
-        Assert.That(Seen.Count, [Is].EqualTo(4))
-        Assert.That(Seen(0), [Is].EqualTo(Seen(1)).And.Contains("You are currently using version " & Global.AddInManager.My.Application.Info.Version.ToString))
-        Assert.That(Seen(2), [Does].StartWith("Webseite öffnen: It was not possible to open the webpage." & vbCrLf & "(http://www.addin-help.example/r.php?x=oam--version)"))
-        Assert.That(Seen(3), [Does].StartWith("Webseite öffnen: It was not possible to open the webpage." & vbCrLf & "(http://www.addin-help.example/)"))
+    Public Sub J20_HelpUpdateAndLinkHandTheirAddressesToTheBrowser()
+        ' An opener first on PATH that writes down each address it is handed.
+        Dim opener As String = Path.Combine(Path.GetTempPath(), "opener" & Process.GetCurrentProcess().Id)
+        Dim got As String = opener & "/got"
+        Directory.CreateDirectory(opener)
+        File.WriteAllText(opener & "/xdg-open", "#!/bin/sh" & vbLf & "echo ""$@"" >> " & got & vbLf)
+        Process.Start("chmod", "+x " & opener & "/xdg-open").WaitForExit()
+        Dim search As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", opener & ":" & search)
+        Try
+            SaveSetting("Language", "en-US")
+            Dim main As frmMain = Start()
+            main.ToolStripButtonHelp.PerformClick()
+            Answer(Press(DialogResult.No))
+            main.ToolStripButtonUpdate.PerformClick()
+            Answer(Press(DialogResult.Yes))
+            main.ToolStripButtonUpdate.PerformClick()
+            Click(main.LinkLabel, New LinkLabelLinkClickedEventArgs(main.LinkLabel.Links(0)))
+            Dim waited As Date = Date.Now
+            Do Until (File.Exists(got) AndAlso File.ReadAllLines(got).Length >= 3) OrElse Date.Now > waited.AddSeconds(10)
+                Threading.Thread.Sleep(100)
+            Loop
+            Assert.That(File.ReadAllLines(got), [Is].EquivalentTo({"http://www.addin-help.example/r.php?x=oam-en-US",
+                "http://www.addin-help.example/r.php?x=oam-en-US-version", "http://www.addin-help.example/"}))
+            Assert.That(Seen.Count, [Is].EqualTo(2))
+            Assert.That(Seen(0), [Is].EqualTo(Seen(1)).And.Contains("You are currently using version " & Global.AddInManager.My.Application.Info.Version.ToString))
+        Finally
+            Environment.SetEnvironmentVariable("PATH", search)
+            Directory.Delete(opener, True)
+        End Try
     End Sub
 
 End Class
