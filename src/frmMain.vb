@@ -334,7 +334,7 @@ Private Sub SetItems(ByVal blnCheckIt As Boolean)
             blnStuffTool = False
 
             ' Prüfen, ob Stufftool
-            If blnExit And IsStuffTool(ListView.Items(i).Text) Then blnStuffTool = True
+            If blnExit And IsStuffTool(ListView.Items(i).SubItems(1).Text) Then blnStuffTool = True
 
             ' Status setzen
             If Not blnStuffTool Then

@@ -62,9 +62,9 @@ Module modRegistry
                     If blnRoot Then strResult = "HKEY_USERS\" & g_strUserSID & "\" Else strResult = g_strUserSID & "\"
                 End If
             End If
-            ' Extensions listed from the Disabled subkey carry "Disabled" in the fourth column.
-            ' InStr returns 0 when it is absent.
-            If InStr(objListItem.SubItems(3).Text, "Disabled") = 0 Then
+            ' Extensions listed from the Disabled subkey carry "Disabled", in any case, in the fourth
+            ' column. InStr returns 0 when it is absent.
+            If InStr(1, objListItem.SubItems(3).Text, "Disabled", CompareMethod.Text) = 0 Then
                 strResult &= "Software\Microsoft\Exchange\Client\Extensions"
             Else
                 strResult &= "Software\Microsoft\Exchange\Client\Extensions\Disabled"

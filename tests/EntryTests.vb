@@ -96,6 +96,27 @@ Public Class EntryTests
     End Sub
 
     <Test>
+    Public Sub J7_J8_DisabledEceShowsItsFileAndOpensItsOwnKey()
+        Dim dll As String = Local(GetUserPath(Environment.UserName)) & "/off.dll"
+        File.WriteAllBytes(dll, New Byte(2999) {})
+        SeedEce(Registry.CurrentUser, "On", "4.0;" & dll & ";1", True)
+        SeedEce(Registry.CurrentUser, "Off", "4.0;" & dll & ";1", False)
+        Registry.CurrentUser.CreateSubKey("Software\Microsoft\Office") ' extensions are looked for only with it
+        Registry.CurrentUser.CreateSubKey("Software\Microsoft\Windows\CurrentVersion\Applets\Regedit").SetValue("LastKey", "Computer")
+        Dim main As frmMain = StartMain()
+        Item(main, "Off (ECE)").Selected = True
+        Dim text As String = ""
+        Answer(Sub(f)
+                   text = DirectCast(f, frmProperties).TextBoxProperties.Text
+                   f.Close()
+               End Sub)
+        main.ToolStripButtonProperties.PerformClick()
+        Assert.That(text, [Does].Contain("Filepath: " & dll & " (3 KB)"))
+        main.ToolStripButtonRegistry.PerformClick()
+        Assert.That(LastKey(), [Is].EqualTo("Computer\HKEY_CURRENT_USER\Software\Microsoft\Exchange\Client\Extensions\Disabled"))
+    End Sub
+
+    <Test>
     Public Sub J9_DeleteAfterConfirmationAndRefreshCounts()
         SeedAddIn(Registry.LocalMachine, "Excel", "Red.AddIn", "Red", 3)
         SeedAddIn(Registry.CurrentUser, "Excel", "Green.AddIn", "Green", 3)

@@ -190,20 +190,21 @@ Public Class ListTests
     End Sub
 
     <Test>
-    Public Sub CtrlChangesHalfOfThoseThatDifferShiftSkipsOwnTools()
-        For Each name As String In {"A", "B", "C", "ContactMaker", "D"}
+    Public Sub CtrlChangesHalfOfThoseThatDifferShiftSkipsOwnToolsAlsoWithThe2010Fix()
+        For Each name As String In {"A", "B", "C", "CopyFolder", "D"}
             SeedAddIn(Registry.CurrentUser, "Excel", name, name, 3)
         Next
+        Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\Excel\Addins\CopyFolder", True).SetValue("RequireShutdownNotification", 1)
         Dim main As frmMain = StartMain()
         Dim checkedNames = Function() main.ListView.CheckedItems.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray()
 
         Holding(main, "ctrl", Sub() main.ToolStripButtonDisableAll.PerformClick())
-        Assert.That(checkedNames(), [Is].EqualTo({"ContactMaker", "D"}))
+        Assert.That(checkedNames(), [Is].EqualTo({"CopyFolder (2010 Fix)", "D"}))
         Holding(main, "ctrl", Sub() main.ToolStripButtonDisableAll.PerformClick())
         Assert.That(checkedNames(), [Is].EqualTo({"D"}))
         Holding(main, "shift", Sub() main.ToolStripButtonEnableAll.PerformClick())
         Assert.That(checkedNames(), [Is].EqualTo({"A", "B", "C", "D"}))
-        Assert.That(Value(Registry.CurrentUser, EXCEL & "ContactMaker", "LoadBehavior"), [Is].EqualTo(0))
+        Assert.That(Value(Registry.CurrentUser, EXCEL & "CopyFolder", "LoadBehavior"), [Is].EqualTo(0))
         Holding(main, "shift", Sub() main.ToolStripButtonDisableAll.PerformClick())
         Assert.That(Value(Registry.CurrentUser, EXCEL & "C", "LoadBehavior"), [Is].EqualTo(0))
         Assert.That(checkedNames(), [Is].Empty)
