@@ -13,7 +13,7 @@ Module modRegistry
             End Try
             If Not regKey Is Nothing Then
                 Dim strResult As String
-                Dim strLastKey As String = regKey.GetValue("LastKey").ToString
+                Dim strLastKey As String = regKey.GetValue("LastKey", "").ToString
                 If strLastKey <> "" Then
                     Try
                         ' Keeps only the root label before the first backslash, so the add-in path
@@ -28,9 +28,9 @@ Module modRegistry
                         ' selected entry. E.g. LastKey "X\Y\Z" becomes "X\" followed by the GetKey
                         ' result.
                         regKey.SetValue("LastKey", strLastKey & "\" & strResult)
-                        If Not regKey Is Nothing Then regKey.Close()
                     End If
                 End If
+                regKey.Close()
             End If
         End If
         ' Runs in every case, even with nothing selected or no key written.
@@ -103,7 +103,7 @@ Module modRegistry
             End If
             Exit Sub
         ElseIf colSelectedListItems.Count > 1 Then
-            ' With several items selected, a key that cannot be opened ends the sub silently
+            ' With several items selected, a key that cannot be opened ends the loop silently
             ' instead of showing a message.
             g_blnDisableEvents = True
         End If
@@ -128,9 +128,9 @@ Module modRegistry
                     ' With several items, only the first item's colour picks the "ALL USERS"
                     ' wording.
                     If colSelectedListItems(0).ForeColor = System.Drawing.Color.Red Then
-                        If MsgBox("Sind Sie wirklich sicher, dass Sie alle markierten Add-Ins für ALLE BENUTZER löschen möchten?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "Add-In löschen") = MsgBoxResult.No Then Exit Sub
+                        If MsgBox("Sind Sie wirklich sicher, dass Sie alle markierten Add-Ins für ALLE BENUTZER löschen möchten?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "Add-In löschen") = MsgBoxResult.No Then g_blnDisableEvents = False : Exit Sub
                     Else
-                        If MsgBox("Sind Sie wirklich sicher, dass Sie alle markierten Add-Ins löschen möchten?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "Add-In löschen") = MsgBoxResult.No Then Exit Sub
+                        If MsgBox("Sind Sie wirklich sicher, dass Sie alle markierten Add-Ins löschen möchten?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "Add-In löschen") = MsgBoxResult.No Then g_blnDisableEvents = False : Exit Sub
                     End If
                 End If
             Else
@@ -146,9 +146,9 @@ Module modRegistry
                     End If
                 Else
                     If colSelectedListItems(0).ForeColor = System.Drawing.Color.Red Then
-                        If MsgBox("Are you really sure that you want to delete all selected Add-Ins for ALL USER?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "Add-In löschen") = MsgBoxResult.No Then Exit Sub
+                        If MsgBox("Are you really sure that you want to delete all selected Add-Ins for ALL USER?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "Add-In löschen") = MsgBoxResult.No Then g_blnDisableEvents = False : Exit Sub
                     Else
-                        If MsgBox("Are you really sure that you want to delete all selected Add-Ins?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "Add-In löschen") = MsgBoxResult.No Then Exit Sub
+                        If MsgBox("Are you really sure that you want to delete all selected Add-Ins?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "Add-In löschen") = MsgBoxResult.No Then g_blnDisableEvents = False : Exit Sub
                     End If
                 End If
             End If
@@ -185,7 +185,7 @@ Module modRegistry
             ' The key is opened first as a check that it exists and is writable before anything is
             ' deleted.
             If regDeleteKey Is Nothing Then
-                If g_blnDisableEvents = True Then Exit Sub
+                If g_blnDisableEvents = True Then Exit For
                 If g_blnGerman = True Then
                     MsgBox("Löschen von " & strValueName & " nicht möglich (Problem mit Registrierung).", MsgBoxStyle.Critical, "Add-In löschen")
                 Else
@@ -219,6 +219,7 @@ Module modRegistry
                     Try
                         regDeleteKey.DeleteValue(strValueName)
                     Catch excError As Exception
+                        regDeleteKey.Close()
                         Exit For
                     End Try
                     If Not regDeleteKey Is Nothing Then regDeleteKey.Close()

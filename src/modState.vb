@@ -89,7 +89,11 @@ Module modState
         If Right(strState, 1) = "|" Then strState = Left(strState, strState.Length - 1)
 
         '//  Write file (and overwrite existing file)
-        My.Computer.FileSystem.WriteAllText(strFile, strState, False)
+        Try
+            My.Computer.FileSystem.WriteAllText(strFile, strState, False)
+        Catch ex As Exception
+            Return False
+        End Try
 
         '//  Check existence of file
         If My.Computer.FileSystem.FileExists(strFile) Then
@@ -154,10 +158,14 @@ Module modState
         iRestored = 0
 
         '//  Read the file and split it into entries
-        strFileContent = My.Computer.FileSystem.ReadAllText(strFile)
+        Try
+            strFileContent = My.Computer.FileSystem.ReadAllText(strFile)
+        Catch ex As Exception
+            strFileContent = ""
+        End Try
 
-        ' An empty file still splits into one empty entry. That entry has no ";" and is skipped,
-        ' so iRestored stays 0 and the "no states restored" message is shown.
+        ' An empty or unreadable file still splits into one empty entry. That entry has no ";"
+        ' and is skipped, so iRestored stays 0 and the "no states restored" message is shown.
         strState = strFileContent.Split(CChar("|"))
 
         If strState Is Nothing Then
@@ -721,7 +729,7 @@ Close:
                     End If
                 End If
 
-                Return blnReturn
+                GoTo Close
 
             Else
 

@@ -93,6 +93,9 @@ Public Class EntryTests
         Assert.That(LastKey(), [Is].EqualTo("Computer"))
         main.ToolStripButtonRegistry.PerformClick()
         Assert.That(LastKey(), [Is].EqualTo("Computer\" & EXCEL & "demo.connect"))
+        Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Applets\Regedit", True).DeleteValue("LastKey")
+        main.ToolStripButtonRegistry.PerformClick()
+        Assert.That(LastKey(), [Is].EqualTo("Computer"))
     End Sub
 
     <Test>
@@ -122,6 +125,12 @@ Public Class EntryTests
         SeedAddIn(Registry.CurrentUser, "Excel", "Green.AddIn", "Green", 3)
         Dim main As frmMain = StartMain()
         Item(main, "Green").Selected = True
+        Item(main, "Red").Selected = True
+        Answer(Press(DialogResult.No))
+        main.ToolStripButtonDeleteKey.PerformClick()
+        Item(main, "Red").Selected = False
+        Item(main, "Green").Checked = False
+        Assert.That(Value(Registry.CurrentUser, "Software\Microsoft\Office\Excel\Addins\Green.AddIn", "LoadBehavior"), [Is].EqualTo(0))
 
         Answer(Press(DialogResult.No))
         main.ToolStripButtonDeleteKey.PerformClick()

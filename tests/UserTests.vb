@@ -194,7 +194,7 @@ Public Class UserTests
     End Sub
 
     <Test>
-    Public Sub J14_RestoreReportsUnmatchedAndMalformedEntries()
+    Public Sub J14_RestoreReportsUnmatchedMalformedAndMissingEntriesSaveAnUnwritablePlace()
         SeedAddIn(Registry.CurrentUser, "Excel", "Calc.Tools", "Calc Tools", 2)
         Dim file As String = Environment.GetEnvironmentVariable("HOME") & "/states.txt"
         Dim main As frmMain = Start()
@@ -203,9 +203,14 @@ Public Class UserTests
             Answer(ChooseFile(file))
             main.ToolStripButtonRestoreState.PerformClick()
         Next
+        IO.File.Delete(file)
+        Answer(ChooseFile(file))
+        main.ToolStripButtonRestoreState.PerformClick()
+        Answer(ChooseFile(file & ".missing/states.txt"))
+        main.ToolStripButtonSaveState.PerformClick()
         Assert.That(Item(main, "Calc Tools").Checked, [Is].False)
         Dim none As String = "Restore state: No states are restored. May be you have choosen the wrong file and/or the contained Add-In information does not fit to the current view."
-        Assert.That(Seen.Where(Function(t) Not t.StartsWith("Please choose")), [Is].EqualTo({none, none, "Restore state: An error occured. Please check the state of the Add-Ins."}))
+        Assert.That(Seen.Where(Function(t) Not t.StartsWith("Please choose")), [Is].EqualTo({none, none, "Restore state: An error occured. Please check the state of the Add-Ins.", none, "Save state: The current state was not saved´."}))
     End Sub
 
     <Test>
