@@ -172,6 +172,7 @@ Module UserRegistry
         Dim blnRC As Boolean
         Dim strUserProfilePath As String = ""
         Dim strNTUserDatBackup = ""
+        Dim strBackupError As String = ""
 
         blnRC = False
         If strUserSID = "" Or strUserName = "" Then Exit Function
@@ -187,14 +188,15 @@ Module UserRegistry
                 Try
                     My.Computer.FileSystem.CopyFile(strUserProfilePath & "\NTUSER.DAT", strUserProfilePath & "\" & strNTUserDatBackup)
                 Catch ex As Exception
+                    strBackupError = ex.Message
                 End Try
                 ' A failed backup does not stop the load below.
                 If Not My.Computer.FileSystem.FileExists(strUserProfilePath & "\" & strNTUserDatBackup) Then
                     If GetSetting("SettingsDialogDebug", "False") Then
                         If g_blnGerman Then
-                            MsgBox("Die Registrierung von Benutzer """ & strUserName & """ konnte nicht gesichert werden." & vbNewLine & vbNewLine & "Fehler: " & Win32Api.TranslateErrorCode(lBool), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly)
+                            MsgBox("Die Registrierung von Benutzer """ & strUserName & """ konnte nicht gesichert werden." & vbNewLine & vbNewLine & "Fehler: " & strBackupError, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly)
                         Else
-                            MsgBox("It was not possible to backup the registry of user """ & strUserName & """." & vbNewLine & vbNewLine & "Error: " & Win32Api.TranslateErrorCode(lBool), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly)
+                            MsgBox("It was not possible to backup the registry of user """ & strUserName & """." & vbNewLine & vbNewLine & "Error: " & strBackupError, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly)
                         End If
                     End If
                 End If
@@ -342,12 +344,16 @@ Module UserRegistry
     End Function
 
     ''' <summary>
-    ''' Passes TP1 and TP2 to AdjustTokenPrivileges again. Each call has its own Try, so a failure
-    ''' in the first still runs the second.
+    ''' Passes TP1 and TP2 to AdjustTokenPrivileges again, with the enabled flag cleared, so both
+    ''' privileges are dropped. Each call has its own Try, so a failure in the first still runs
+    ''' the second.
     ''' </summary>
     Public Sub Deinitialize_User_Registry()
         Dim lBool As Integer
         Dim lbytReturn As Integer = 0
+
+        TP1.Privileges.attributes = 0
+        TP2.Privileges.attributes = 0
 
         Try
             lBool = AdjustTokenPrivileges(MyToken, 0, TP1, TP1.Size(), Nothing, lbytReturn)

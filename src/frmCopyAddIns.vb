@@ -46,7 +46,7 @@ Public Class frmCopyAddIns
             ToolStripButtonCopy.ToolTipText = "Kopiervorgang starten"
             ToolStripButtonResult.ToolTipText = "Logdatei anzeigen (+STRG=Logdatei löschen)"
             ToolStripButtonRestore.ToolTipText = "Registrierung wiederherstellen"
-            ToolStripButtonExit.Text = "Beenden"
+            ToolStripButtonExit.ToolTipText = "Beenden"
         Else
             Me.Text = "Copy Add-Ins"
             ToolStripLabelUser.Text = "User:"
@@ -91,9 +91,9 @@ Public Class frmCopyAddIns
         End Try
         ' An empty file is handled like a missing one, with no trailing old text.
         If strOldText <> "" Then
-            strOldText = "[" & Date.Now.ToString("yyyy-MM-dd hh:mm:ss") & "] - " & strText & vbCrLf & strOldText
+            strOldText = "[" & Date.Now.ToString("yyyy-MM-dd HH:mm:ss") & "] - " & strText & vbCrLf & strOldText
         Else
-            strOldText = "[" & Date.Now.ToString("yyyy-MM-dd hh:mm:ss") & "] - " & strText & vbCrLf
+            strOldText = "[" & Date.Now.ToString("yyyy-MM-dd HH:mm:ss") & "] - " & strText & vbCrLf
         End If
         My.Computer.FileSystem.WriteAllText(m_strFile, strOldText, False)
     End Sub
@@ -360,6 +360,8 @@ Public Class frmCopyAddIns
                                     WriteToLogFile(strCurUser & ": Error (not possible to create branch """ & strRegistryPath & """)")
                                 End If
                                 ' next add-in
+                                objCurRegKey.Close()
+                                objCurRegKey = Nothing
                                 Continue For
                             End If
                         Else
@@ -388,6 +390,8 @@ Public Class frmCopyAddIns
                                     WriteToLogFile(strCurUser & ": Error (not possible to create branch """ & strRegistryPath & "\" & strRegistryKey & """)")
                                 End If
                                 ' next add-in
+                                objCurRegKey.Close()
+                                objCurRegKey = Nothing
                                 Continue For
                             End If
                         End If
@@ -500,9 +504,8 @@ Public Class frmCopyAddIns
         Dim ex As Exception = Nothing
         For Each strRegValue In objCurRegKey.GetValueNames()
             Try
-                ' SetValue without a RegistryValueKind takes the kind from the .NET type of the
-                ' value that was read.
-                objUserRegKey.SetValue(strRegValue, objCurRegKey.GetValue(strRegValue))
+                ' The value is copied unexpanded, with the kind it has in the source key.
+                objUserRegKey.SetValue(strRegValue, objCurRegKey.GetValue(strRegValue, Nothing, Microsoft.Win32.RegistryValueOptions.DoNotExpandEnvironmentNames), objCurRegKey.GetValueKind(strRegValue))
                 ' The read-back check compares ToString results. For binary and multi-string
                 ' values this gives the array type name, so for those the check compares types,
                 ' not contents.

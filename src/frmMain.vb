@@ -701,7 +701,7 @@ Private Sub FindItem(ByVal objListItem As ListViewItem, ByRef blnAdmin As Boolea
         If ListView.Items(Counter).SubItems(4).Text = objListItem.SubItems(4).Text Then
 
             ' Doppelten Eintrag hinzufügen, wenn nicht schon in der Liste
-            If Not InList(objListItem) Then
+            If Not InList(objListItem) AndAlso Not InList(ListView.Items(Counter)) Then
 
                 ' Doppelte Einträge ermitteln und Item hinzufügen
                 If ListView.Items(Counter).ForeColor = Color.Red Then
@@ -906,7 +906,7 @@ Private Sub ToolStripButtonInfo_Click(ByVal sender As System.Object, ByVal e As 
 
     ' Infos anzeigen
     If Control.ModifierKeys = Keys.Control Then
-        MsgBox("Computername: " & Environment.UserDomainName & ControlChars.NewLine & "Angemeldeter Benutzer: " & Environment.UserName, MsgBoxStyle.Information, "Systeminformation")
+        MsgBox("Computername: " & Environment.MachineName & ControlChars.NewLine & "Angemeldeter Benutzer: " & Environment.UserName, MsgBoxStyle.Information, "Systeminformation")
     Else
         ShowInfoDialog()
     End If

@@ -141,7 +141,7 @@ Module modAddInList
   End Sub
 
   '################################################################################
-  Private Sub CreateTextList(ByVal blnShow As Boolean)
+  Private Function CreateTextList(ByVal blnShow As Boolean) As Boolean
     '################################################################################
     Dim strList As String = GetList()
     Dim objException As Exception
@@ -168,14 +168,15 @@ Module modAddInList
                  MsgBoxStyle.Critical, _
                  "Delete old report")
         End If
-        Exit Sub
+        Exit Function
       End If
     End If
 
     ' False means the file is overwritten, not appended to.
     My.Computer.FileSystem.WriteAllText(m_strFile, strList, False)
     If blnShow Then OpenFile()
-  End Sub
+    Return True
+  End Function
 
   '################################################################################
   Private Sub CreateEmail(ByVal blnAttachment As Boolean)
@@ -206,7 +207,7 @@ Module modAddInList
     ' With an attachment the report is first written to the desktop file and attached from there.
     ' Without one, the report text is appended to the body.
     If blnAttachment Then
-      CreateTextList(False)
+      If Not CreateTextList(False) Then Exit Sub
       objItem.Attachments.Add(m_strFile)
       objItem.Body = strBody
     Else

@@ -74,14 +74,17 @@ Module modAddIns
     Private Sub EnumerateOffice(ByRef objRegKey As RegistryKey)
 
         Dim objSubRegKey As RegistryKey = Nothing
+        Dim objProgramRegKey As RegistryKey = Nothing
         Dim strSubKey As String
         Dim objException As Exception
 
         For Each strSubKey In objRegKey.GetSubKeyNames()
             Try
-                ' If the program key can't be opened, the chained OpenSubKey throws, and the
+                ' If the program key can't be opened, the second OpenSubKey throws, and the
                 ' catch leaves objSubRegKey as Nothing, so that subkey is skipped.
-                objSubRegKey = objRegKey.OpenSubKey(strSubKey).OpenSubKey("Addins")
+                objProgramRegKey = objRegKey.OpenSubKey(strSubKey)
+                objSubRegKey = objProgramRegKey.OpenSubKey("Addins")
+                objProgramRegKey.Close()
             Catch ex As Exception
                 objException = ex
             End Try
@@ -161,6 +164,8 @@ Module modAddIns
                     objSubRegKey = Nothing
                     Exit Sub
                 End If
+                objSubRegKey.Close()
+                objSubRegKey = Nothing
             End If
 
             'If not we have to look if ECE is disabled
@@ -189,6 +194,7 @@ Module modAddIns
                     objSubRegKey = Nothing
                     Exit Sub
                 End If
+                objSubRegKey.Close()
             End If
         End If
 

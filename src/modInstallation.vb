@@ -79,7 +79,8 @@ End Sub
 
 ''' <summary>
 ''' Column 3 holds the key path and column 4 the Add-In key name. The same relative path is used
-''' under HKEY_LOCAL_MACHINE and under the user hive. Returns True once all values are copied.
+''' under HKEY_LOCAL_MACHINE and under the user hive. Returns True once all values are copied and
+''' the all-users key is deleted.
 ''' </summary>
 Private Function ChangeAddInToCurrentUser(ByVal objListItem As ListViewItem) As Boolean
     'change kind of installation from all users to current user for Add-In
@@ -163,7 +164,7 @@ Private Function ChangeAddInToCurrentUser(ByVal objListItem As ListViewItem) As 
     For j = 0 To strNames.Length - 1
         strName = strNames(j)
         Try
-            objKeyCurrent.SetValue(strName, objKeyAll.GetValue(strName))
+            objKeyCurrent.SetValue(strName, objKeyAll.GetValue(strName, Nothing, Microsoft.Win32.RegistryValueOptions.DoNotExpandEnvironmentNames), objKeyAll.GetValueKind(strName))
         Catch ex As Exception
             ' Stops at the first value that cannot be written. The all-users key is kept and the
             ' result stays False; values already written remain in the user key.
@@ -174,11 +175,12 @@ Private Function ChangeAddInToCurrentUser(ByVal objListItem As ListViewItem) As 
     'delete items
     Try
         ' The key is closed before deleting it and set to Nothing so closekeys does not close it
-        ' again. A failed delete is ignored and the result still becomes True.
+        ' again. A failed delete leaves the add-in in both hives and the result False.
         objKeyAll.Close()
         objKeyAll = Nothing
         Microsoft.Win32.Registry.LocalMachine.DeleteSubKey(strPathAll)
     Catch ex As Exception
+        GoTo closekeys
     End Try
 
     ChangeAddInToCurrentUser = True
@@ -291,7 +293,7 @@ Private Function ChangeAddInToAllUsers(ByVal objListItem As ListViewItem) As Boo
     For j = 0 To strNames.Length - 1
         strName = strNames(j)
         Try
-            objKeyAll.SetValue(strName, objKeyCurrent.GetValue(strName))
+            objKeyAll.SetValue(strName, objKeyCurrent.GetValue(strName, Nothing, Microsoft.Win32.RegistryValueOptions.DoNotExpandEnvironmentNames), objKeyCurrent.GetValueKind(strName))
         Catch ex As Exception
             ' Stops at the first value that cannot be written. The user key is kept and the result
             ' stays False.
@@ -301,7 +303,8 @@ Private Function ChangeAddInToAllUsers(ByVal objListItem As ListViewItem) As Boo
 
     'delete key
     Try
-        ' The user key is deleted only after all values were copied. A failed delete is ignored.
+        ' The user key is deleted only after all values were copied. A failed delete leaves the
+        ' add-in in both hives and the result False.
         If g_blnCurrentUser Then
             objKeyCurrent.Close()
             Microsoft.Win32.Registry.CurrentUser.DeleteSubKey(strPathAll)
@@ -311,6 +314,7 @@ Private Function ChangeAddInToAllUsers(ByVal objListItem As ListViewItem) As Boo
             Microsoft.Win32.Registry.Users.DeleteSubKey(g_strUserSID & "\" & strPathAll)
         End If
     Catch ex As Exception
+        GoTo closekeys
     End Try
 
     ' The all-users key is still open here and is needed for its Name on the root column.

@@ -57,7 +57,7 @@ Public Class StartTests
         Holding(main, "ctrl", Sub() main.ToolStripButtonInfo.PerformClick())
 
         Assert.That(Seen, [Is].EqualTo({"Terms of use: frmInfo", "Terms of use: frmInfo",
-            "Systeminformation: Computername: " & Environment.UserDomainName & vbCrLf & "Angemeldeter Benutzer: " & Environment.UserName}))
+            "Systeminformation: Computername: " & Environment.MachineName & vbCrLf & "Angemeldeter Benutzer: " & Environment.UserName}))
         Assert.That(main.Visible, [Is].True)
     End Sub
 
