@@ -21,7 +21,6 @@ Public Module Win32Api
             Dim nSize As Integer = 255
             Dim Ret As Integer
             Dim Res As Integer
-            sError = New String(" "c, nSize)
             sError = Space(nSize)
             Ret = FORMAT_MESSAGE_FROM_SYSTEM Or LANG_NEUTRAL
             Dim lpSource As IntPtr = New IntPtr()

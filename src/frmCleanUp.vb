@@ -20,7 +20,6 @@ Public Class frmCleanUp
         Dim cLV6 As New System.Windows.Forms.ColumnHeader
         Dim cLV7 As New System.Windows.Forms.ColumnHeader
         Dim cLV8 As New System.Windows.Forms.ColumnHeader
-        Dim cLV9 As New System.Windows.Forms.ColumnHeader
 
         ' KeyPreview lets the form see key presses before the focused control, so the Escape
         ' handler below fires even while the list has focus.

@@ -7,8 +7,6 @@ Public Class frmCopyAddIns
     Private m_strFile As String = ""
 
     Private Sub frmCopyAddIns_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
-        Dim olisICurrentItem As ListViewItem = Nothing
-
         ' This lets the form's KeyDown handler see Escape even while the list has focus.
         Me.KeyPreview = True
 

@@ -59,7 +59,6 @@ Module modAddInList
   '################################################################################
   Public Sub CreateAddInList()
     '################################################################################
-    Dim objException As Exception
     Dim strListKind As String = ""
 
     ' GetObject with an empty path attaches only to an Outlook instance that is already running.
@@ -67,7 +66,6 @@ Module modAddInList
     Try
       m_objOutlook = GetObject(, "Outlook.Application")
     Catch ex As Exception
-      objException = ex
     End Try
 
     ' Events stay disabled while the radio buttons and check box are set from stored settings.
@@ -144,7 +142,6 @@ Module modAddInList
   Private Function CreateTextList(ByVal blnShow As Boolean) As Boolean
     '################################################################################
     Dim strList As String = GetList()
-    Dim objException As Exception
 
     ' The old report is deleted first. If it still exists afterwards, for example because it is
     ' held open, the method stops without writing. The existence check, not the swallowed
@@ -153,7 +150,6 @@ Module modAddInList
       Try
         Kill(m_strFile)
       Catch ex As Exception
-        objException = ex
       End Try
 
       If My.Computer.FileSystem.FileExists(m_strFile) Then
@@ -181,7 +177,6 @@ Module modAddInList
   '################################################################################
   Private Sub CreateEmail(ByVal blnAttachment As Boolean)
     '################################################################################
-    Dim objException As Exception
     Dim strList As String = ""
     Dim strBody As String = ""
     Dim objItem As Object
@@ -220,7 +215,6 @@ Module modAddInList
       Try
         Kill(m_strFile)
       Catch ex As Exception
-        objException = ex
       End Try
     End If
 
@@ -292,16 +286,9 @@ Module modAddInList
   Private Sub ListItems(ByVal objColor As Color, ByRef strList As String)
     '################################################################################
     Dim lngItems As Long
-    Dim strInstallTypeForAllUsers As String = ""
-    Dim strClassName As String = ""
-    Dim strClsid As String = ""
     Dim intIndex As Integer = 0
 
     For intIndex = 0 To frmMain.ListView.Items.Count - 1
-      strInstallTypeForAllUsers = ""
-      strClassName = ""
-      strClsid = ""
-
       ' Color equality compares the named state as well as the ARGB value. Items coloured with an
       ' equal ARGB value that is not Color.Red or Color.Green do not match here.
       If frmMain.ListView.Items(intIndex).ForeColor = objColor Then
@@ -472,14 +459,12 @@ Module modAddInList
   Private Function GetAddInProgramFile(ByVal objListItem As ListViewItem, ByRef strCLSID As String) As String
     '################################################################################
     Dim objKey As Microsoft.Win32.RegistryKey = Nothing
-    Dim objException As Exception
 
     Try
       ' The text of sub-item 4 is used as a key name under HKEY_CLASSES_ROOT. Its Clsid default
       ' value gives the class id. Keys are opened read-only.
       objKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(objListItem.SubItems(4).Text & "\Clsid", False)
     Catch ex As Exception
-      objException = ex
       Return ""
     End Try
 
@@ -494,7 +479,6 @@ Module modAddInList
       ' The default value of CLSID\<id>\InprocServer32 is taken as the file path.
       objKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey("CLSID\" & strCLSID & "\InprocServer32", False)
     Catch ex As Exception
-      objException = ex
       Return ""
     End Try
 
@@ -511,7 +495,6 @@ Module modAddInList
     Dim objKey As Microsoft.Win32.RegistryKey = Nothing
     Dim strValue As String = ""
     Dim strParts() As String
-    Dim objException As Exception
     Dim strRegistryKey As String = ""
 
     strRegistryKey = GetKey(objListItem, False)
@@ -522,21 +505,18 @@ Module modAddInList
       Try
         objKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(strRegistryKey, False)
       Catch ex As Exception
-        objException = ex
         Return ""
       End Try
     ElseIf g_blnCurrentUser Then
       Try
         objKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(strRegistryKey, False)
       Catch ex As Exception
-        objException = ex
         Return ""
       End Try
     Else
       Try
         objKey = Microsoft.Win32.Registry.Users.OpenSubKey(strRegistryKey, False)
       Catch ex As Exception
-        objException = ex
         Return ""
       End Try
     End If
@@ -560,15 +540,13 @@ Module modAddInList
   '################################################################################
   Private Sub OpenFile()
     '################################################################################
-    Dim objException As Exception
 
     If My.Computer.FileSystem.FileExists(m_strFile) Then
       Try
         ' Opens the report in Notepad. A start failure is shown as a message rather than thrown.
         System.Diagnostics.Process.Start("notepad", m_strFile)
       Catch ex As Exception
-        objException = ex
-        MsgBox(objException.Message, MsgBoxStyle.Critical)
+        MsgBox(ex.Message, MsgBoxStyle.Critical)
       End Try
     Else
       If g_blnGerman Then

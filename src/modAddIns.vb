@@ -76,7 +76,6 @@ Module modAddIns
         Dim objSubRegKey As RegistryKey = Nothing
         Dim objProgramRegKey As RegistryKey = Nothing
         Dim strSubKey As String
-        Dim objException As Exception
 
         For Each strSubKey In objRegKey.GetSubKeyNames()
             Try
@@ -86,7 +85,6 @@ Module modAddIns
                 objSubRegKey = objProgramRegKey.OpenSubKey("Addins")
                 objProgramRegKey.Close()
             Catch ex As Exception
-                objException = ex
             End Try
 
             If Not objSubRegKey Is Nothing Then
@@ -507,7 +505,6 @@ Module modAddIns
         Dim strName As String
         Dim strLoadBehaviour As String
         Dim strSubKey As String
-        Dim objException As Exception
 
         'List all subkeys
         'Why does this work?
@@ -516,7 +513,6 @@ Module modAddIns
             ' If the key can't be read, nothing is listed for it.
             objRegKey.GetValueNames()
         Catch ex As Exception
-            objException = ex
             Exit Sub
         End Try
         For Each strSubKey In objRegKey.GetSubKeyNames()
@@ -528,7 +524,6 @@ Module modAddIns
                 ' previous one.
                 objSubRegKey = objRegKey.OpenSubKey(strSubKey)
             Catch ex As Exception
-                objException = ex
             End Try
 
             If Not objSubRegKey Is Nothing Then
@@ -539,7 +534,6 @@ Module modAddIns
                     ' The catch block is the fallback for an absent FriendlyName.
                     strName = objSubRegKey.GetValue("FriendlyName").ToString
                 Catch ex As Exception
-                    objException = ex
                     strName = strSubKey.Replace(".ComAddIn", "")
                     'This is a bug in Microsoft Office XP
                     If strName = "ZZZFixMyBars" Then strName = "FixMyBars"
@@ -558,7 +552,6 @@ Module modAddIns
                     ' disabled.
                     strLoadBehaviour = objSubRegKey.GetValue("LoadBehavior").ToString
                 Catch ex As Exception
-                    objException = ex
                     strLoadBehaviour = "0"
                 End Try
 
@@ -566,7 +559,6 @@ Module modAddIns
                 Try
                     strDescription = objSubRegKey.GetValue("Description").ToString
                 Catch ex As Exception
-                    objException = ex
                     If g_blnGerman = True Then
                         strDescription = "Keine Beschreibung verfügbar"
                     Else
@@ -580,7 +572,6 @@ Module modAddIns
                     ' Type 3 keeps only such add-ins.
                     strFix = objSubRegKey.GetValue("RequireShutdownNotification").ToString
                 Catch ex As Exception
-                    objException = ex
                     'Not found
                 End Try
 
@@ -654,7 +645,6 @@ Module modAddIns
         Dim strValueName As String
         Dim strValue As String
         Dim objLvi As ListViewItem
-        Dim objException As Exception
 
         'List all values
         'Why does this work?
@@ -662,7 +652,6 @@ Module modAddIns
         Try
             objRegKey.GetValueNames()
         Catch ex As Exception
-            objException = ex
             Exit Sub
         End Try
         ' The catch above turns a value whose GetValue is Nothing into an empty string, which
@@ -671,7 +660,6 @@ Module modAddIns
             Try
                 strValue = objRegKey.GetValue(strValueName).ToString
             Catch ex As Exception
-                objException = ex
                 strValue = ""
             End Try
 

@@ -13,7 +13,6 @@ Public Module modUsers
 
             Dim search As New ManagementObjectSearcher(query)
             Dim info As ManagementObject
-            Dim fmt As TextFormat = TextFormat.Mof
             Dim User As UserInfo
 
             For Each info In search.Get()

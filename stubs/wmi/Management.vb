@@ -3,10 +3,6 @@
 ' Queries: "Select * From <Class> [Where Prop='value' [AND Prop='value' ...]]".
 Namespace System.Management
 
-    Public Enum TextFormat
-        Mof = 0
-    End Enum
-
     Public Class ObjectQuery
         Friend ReadOnly ClassName As String
         Friend ReadOnly Conditions As New List(Of KeyValuePair(Of String, String))
