@@ -13,7 +13,7 @@ Imports System.Runtime.InteropServices
 ''' </summary>
 Module UserRegistry
     ''' Win32 API Constants
-    Private Const TOKEN_ADJUST_PRIVLEGES As UInteger = &H20
+    Private Const TOKEN_ADJUST_PRIVILEGES As UInteger = &H20
     Private Const TOKEN_QUERY As UInteger = &H8
     Private Const SE_PRIVILEGE_ENABLED As UInteger = &H2
     Private Const HKEY_USERS As UInteger = &H80000003UI   'http://support.microsoft.com/kb/111544
@@ -28,8 +28,8 @@ Module UserRegistry
     ''' Both structures are kept so that Deinitialize_User_Registry can pass them to
     ''' AdjustTokenPrivileges again.
     ''' </summary>
-    Private TP1 As TOKEN_PRIVILEGES
-    Private TP2 As TOKEN_PRIVILEGES
+    Private RestorePrivilege As TOKEN_PRIVILEGES
+    Private BackupPrivilege As TOKEN_PRIVILEGES
 
     Private hBlob As IntPtr
 
@@ -104,7 +104,7 @@ Module UserRegistry
         ' Open the token of the current process
         lBool = OpenProcessToken( _
           cProcess, _
-          CType(TOKEN_ADJUST_PRIVLEGES Or TOKEN_QUERY, UInteger), _
+          TOKEN_ADJUST_PRIVILEGES Or TOKEN_QUERY, _
           MyToken)
         ' Win32Exception() with no arguments reads Marshal.GetLastWin32Error, which only holds
         ' this call's error because the import sets SetLastError:=True.
@@ -127,9 +127,9 @@ Module UserRegistry
         End If
 
         ' Enable the restore privilege
-        TP1.PrivilegeCount = 1
-        TP1.Privileges.attributes = SE_PRIVILEGE_ENABLED
-        TP1.Privileges.luid = RestoreLuid
+        RestorePrivilege.PrivilegeCount = 1
+        RestorePrivilege.Privileges.attributes = SE_PRIVILEGE_ENABLED
+        RestorePrivilege.Privileges.luid = RestoreLuid
 
         ' Apply the restore privilege to the token
         lbytReturn = 0
@@ -138,7 +138,7 @@ Module UserRegistry
         lBool = AdjustTokenPrivileges( _
           MyToken, _
           0, _
-          TP1, TP1.Size(), _
+          RestorePrivilege, RestorePrivilege.Size(), _
           PreviousState, _
           lbytReturn)
         If lBool = 0 Then
@@ -146,15 +146,15 @@ Module UserRegistry
         End If
 
         ' Enable the backup privilege
-        TP2.PrivilegeCount = 1
-        TP2.Privileges.attributes = SE_PRIVILEGE_ENABLED
-        TP2.Privileges.luid = BackupLuid
+        BackupPrivilege.PrivilegeCount = 1
+        BackupPrivilege.Privileges.attributes = SE_PRIVILEGE_ENABLED
+        BackupPrivilege.Privileges.luid = BackupLuid
 
         ' Apply the backup privilege to the token
         lBool = AdjustTokenPrivileges( _
           MyToken, _
           0, _
-          TP2, TP2.Size(), _
+          BackupPrivilege, BackupPrivilege.Size(), _
           PreviousState, _
           lbytReturn)
         If lBool = 0 Then
@@ -344,24 +344,24 @@ Module UserRegistry
     End Function
 
     ''' <summary>
-    ''' Passes TP1 and TP2 to AdjustTokenPrivileges again, with the enabled flag cleared, so both
-    ''' privileges are dropped. Each call has its own Try, so a failure in the first still runs
-    ''' the second.
+    ''' Passes RestorePrivilege and BackupPrivilege to AdjustTokenPrivileges again, with the
+    ''' enabled flag cleared, so both privileges are dropped. Each call has its own Try, so a
+    ''' failure in the first still runs the second.
     ''' </summary>
     Public Sub Deinitialize_User_Registry()
         Dim lBool As Integer
         Dim lbytReturn As Integer = 0
 
-        TP1.Privileges.attributes = 0
-        TP2.Privileges.attributes = 0
+        RestorePrivilege.Privileges.attributes = 0
+        BackupPrivilege.Privileges.attributes = 0
 
         Try
-            lBool = AdjustTokenPrivileges(MyToken, 0, TP1, TP1.Size(), Nothing, lbytReturn)
+            lBool = AdjustTokenPrivileges(MyToken, 0, RestorePrivilege, RestorePrivilege.Size(), Nothing, lbytReturn)
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
         Try
-            lBool = AdjustTokenPrivileges(MyToken, 0, TP2, TP2.Size(), Nothing, lbytReturn)
+            lBool = AdjustTokenPrivileges(MyToken, 0, BackupPrivilege, BackupPrivilege.Size(), Nothing, lbytReturn)
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try

@@ -203,7 +203,7 @@ Private Sub ToolStripComboBoxProgram_SelectedIndexChanged(ByVal sender As System
 
 End Sub
 
-Private Sub ToolStripComboBoxIntallation_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripComboBoxInstallation.SelectedIndexChanged
+Private Sub ToolStripComboBoxInstallation_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripComboBoxInstallation.SelectedIndexChanged
 
     ' Wenn Ereignisse ignoriert werden sollen, die Funktion verlassen
     If g_blnDisableEvents Then Exit Sub
@@ -281,11 +281,11 @@ Private Sub SetItems(ByVal blnCheckIt As Boolean)
     Dim i As Integer
     Dim c As Integer
     Dim blnStuffTool As Boolean
-    Dim blnExit As Boolean
+    Dim blnSkipStuffTools As Boolean
     Dim intLimit As Integer = 0
 
     c = 0
-    blnExit = False
+    blnSkipStuffTools = False
     ' Events stay disabled while Checked is set in code below. This keeps ListView_ItemChecked
     ' from calling SetState a second time for the same item, and CountAddIns runs once at the end
     ' instead.
@@ -294,7 +294,7 @@ Private Sub SetItems(ByVal blnCheckIt As Boolean)
     ' ModifierKeys is compared for equality. Shift alone skips items that IsStuffTool matches.
     ' Shift together with Control matches neither test, so every item is set.
     If Control.ModifierKeys = Keys.Shift Then
-        blnExit = True
+        blnSkipStuffTools = True
     End If
 
     ' With Control held, only half of the items whose state differs are changed, in list order.
@@ -334,7 +334,7 @@ Private Sub SetItems(ByVal blnCheckIt As Boolean)
             blnStuffTool = False
 
             ' Prüfen, ob Stufftool
-            If blnExit And IsStuffTool(ListView.Items(i).SubItems(1).Text) Then blnStuffTool = True
+            If blnSkipStuffTools And IsStuffTool(ListView.Items(i).SubItems(1).Text) Then blnStuffTool = True
 
             ' Status setzen
             If Not blnStuffTool Then
@@ -758,8 +758,8 @@ Private Sub ToolStripButtonExtendDat_Click(ByVal sender As System.Object, ByVal 
 
     ' Pfad zum Löschen festlegen
     strDeletePath = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)
-    strDeletePath = CStr(strDeletePath & "\Microsoft\Outlook")
-    strExtendDatPath = CStr(strDeletePath & "\extend.dat")
+    strDeletePath = strDeletePath & "\Microsoft\Outlook"
+    strExtendDatPath = strDeletePath & "\extend.dat"
 
     ' Prüfen, ob die Datei im Datensicherungsordner respektive Applikationsordner vorhanden ist
     If LCase(Dir(strExtendDatPath, FileAttribute.Normal)) = "extend.dat" Then

@@ -820,9 +820,9 @@ Module modAddIns
     Public Sub CountAddIns()
 
         Dim intACheck As Integer
-        Dim intAUnCheck As Integer
+        Dim intATotal As Integer
         Dim intMCheck As Integer
-        Dim intMUnCheck As Integer
+        Dim intMTotal As Integer
         Dim intT1 As Integer
 
         With frmMain
@@ -831,12 +831,12 @@ Module modAddIns
             For intT1 = 0 To .ListView.Items.Count - 1
                 If .ListView.Items(intT1).ForeColor = Color.Red Then
                     'Count only is installation = 0 or 1
-                    intAUnCheck += 1
+                    intATotal += 1
                     If .ListView.Items(intT1).Checked = True Then
                         intACheck += 1
                     End If
                 Else
-                    intMUnCheck += 1
+                    intMTotal += 1
                     If .ListView.Items(intT1).Checked = True Then
                         intMCheck += 1
                     End If
@@ -844,11 +844,11 @@ Module modAddIns
             Next
             'Assign values
             If g_blnGerman = True Then
-                .LabelAll.Text = "Rot = Für alle Benutzer installiert (" & intACheck & "/" & intAUnCheck & ")"
-                .LabelMe.Text = "Grün = Für ausgewählten Benutzer installiert (" & intMCheck & "/" & intMUnCheck & ")"
+                .LabelAll.Text = "Rot = Für alle Benutzer installiert (" & intACheck & "/" & intATotal & ")"
+                .LabelMe.Text = "Grün = Für ausgewählten Benutzer installiert (" & intMCheck & "/" & intMTotal & ")"
             Else
-                .LabelAll.Text = "Red = Installed for all users (" & intACheck & "/" & intAUnCheck & ")"
-                .LabelMe.Text = "Green = Installed for selected user (" & intMCheck & "/" & intMUnCheck & ")"
+                .LabelAll.Text = "Red = Installed for all users (" & intACheck & "/" & intATotal & ")"
+                .LabelMe.Text = "Green = Installed for selected user (" & intMCheck & "/" & intMTotal & ")"
             End If
         End With
 

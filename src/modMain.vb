@@ -334,7 +334,7 @@ Module modMain
             End If
             .ToolStripComboBoxProgram.Items.Add("Office")
             If Not g_aryPrograms Is Nothing Then
-                For intI = CInt(0) To g_aryPrograms.Length - 1
+                For intI = 0 To g_aryPrograms.Length - 1
                     .ToolStripComboBoxProgram.Items.Add(g_aryPrograms(intI))
                 Next
             End If

@@ -98,7 +98,7 @@ Public Module modUsers
                 Dim args(1) As String
                 ' GetOwner writes the user name into args(0) and the domain into args(1). Returns
                 ' "" when no process matches or any step fails.
-                info.InvokeMethod("GetOwner", CType(args, Object()))
+                info.InvokeMethod("GetOwner", args)
                 strOwner = args(0).ToString()
                 Exit For
             Next
