@@ -138,18 +138,18 @@ Module modAddIns
             Select Case strRoot
                 Case "CU"
                     Try
-                        objSubRegKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Exchange\Client\Extensions")
+                        objSubRegKey = Registry.CurrentUser.OpenSubKey(ECEENABLED)
                     Catch ex As Exception
                     End Try
                 Case "LM"
                     Try
-                        objSubRegKey = Registry.LocalMachine.OpenSubKey("Software\Microsoft\Exchange\Client\Extensions")
+                        objSubRegKey = Registry.LocalMachine.OpenSubKey(ECEENABLED)
                     Catch ex As Exception
                     End Try
                 ' Covers the "Users" root, where the hive is under HKEY_USERS\<strSid>.
                 Case Else
                     Try
-                        objSubRegKey = Registry.Users.OpenSubKey(strSid & "\Software\Microsoft\Exchange\Client\Extensions")
+                        objSubRegKey = Registry.Users.OpenSubKey(strSid & "\" & ECEENABLED)
                     Catch ex As Exception
                     End Try
             End Select
@@ -170,17 +170,17 @@ Module modAddIns
             Select Case strRoot
                 Case "CU"
                     Try
-                        objSubRegKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Exchange\Client\Extensions\Disabled")
+                        objSubRegKey = Registry.CurrentUser.OpenSubKey(ECEDISABLED)
                     Catch ex As Exception
                     End Try
                 Case "LM"
                     Try
-                        objSubRegKey = Registry.LocalMachine.OpenSubKey("Software\Microsoft\Exchange\Client\Extensions\Disabled")
+                        objSubRegKey = Registry.LocalMachine.OpenSubKey(ECEDISABLED)
                     Catch ex As Exception
                     End Try
                 Case Else
                     Try
-                        objSubRegKey = Registry.Users.OpenSubKey(strSid & "\Software\Microsoft\Exchange\Client\Extensions\Disabled")
+                        objSubRegKey = Registry.Users.OpenSubKey(strSid & "\" & ECEDISABLED)
                     Catch ex As Exception
                     End Try
             End Select
@@ -369,7 +369,7 @@ Module modAddIns
                 'But only if all shall be displayed or outlook normal addins, except outlook extension shall be displayed
 
                 Try
-                    objRegKey = Registry.LocalMachine.OpenSubKey("Software\Microsoft\Exchange\Client\Extensions")
+                    objRegKey = Registry.LocalMachine.OpenSubKey(ECEENABLED)
                 Catch ex As Exception
                 End Try
 
@@ -382,7 +382,7 @@ Module modAddIns
                 End If
 
                 Try
-                    objRegKey = Registry.LocalMachine.OpenSubKey("Software\Microsoft\Exchange\Client\Extensions\Disabled")
+                    objRegKey = Registry.LocalMachine.OpenSubKey(ECEDISABLED)
                 Catch ex As Exception
                 End Try
 
@@ -426,9 +426,9 @@ Module modAddIns
 
                 Try
                     If g_blnCurrentUser = True Then
-                        objRegKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Exchange\Client\Extensions", False)
+                        objRegKey = Registry.CurrentUser.OpenSubKey(ECEENABLED, False)
                     Else
-                        objRegKey = Registry.Users.OpenSubKey(g_strUserSID & "\Software\Microsoft\Exchange\Client\Extensions", False)
+                        objRegKey = Registry.Users.OpenSubKey(g_strUserSID & "\" & ECEENABLED, False)
                     End If
                 Catch ex As Exception
                 End Try
@@ -441,9 +441,9 @@ Module modAddIns
 
                 Try
                     If g_blnCurrentUser = True Then
-                        objRegKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Exchange\Client\Extensions\Disabled")
+                        objRegKey = Registry.CurrentUser.OpenSubKey(ECEDISABLED)
                     Else
-                        objRegKey = Registry.Users.OpenSubKey(g_strUserSID & "\Software\Microsoft\Exchange\Client\Extensions\Disabled")
+                        objRegKey = Registry.Users.OpenSubKey(g_strUserSID & "\" & ECEDISABLED)
                     End If
                 Catch ex As Exception
                 End Try

@@ -366,9 +366,9 @@ Private Function ChangeExtensionToCurrentUser(ByVal objListItem As ListViewItem)
     Dim strPathAll As String
     ' The unchecked state selects the "Disabled" key, in both hives alike.
     If objListItem.Checked = False Then
-        strPathAll = "Software\Microsoft\Exchange\Client\Extensions\Disabled"
+        strPathAll = ECEDISABLED
     Else
-        strPathAll = "Software\Microsoft\Exchange\Client\Extensions"
+        strPathAll = ECEENABLED
     End If
 
     'open all users Extension key: writable -> deleting later possible
@@ -457,15 +457,15 @@ Private Function ChangeExtensionToCurrentUser(ByVal objListItem As ListViewItem)
     If objListItem.Checked = False And objKeyAll.ValueCount = 0 Then
         If objListItem.ForeColor = Color.Green Then
             Try
-                Microsoft.Win32.Registry.LocalMachine.DeleteSubKey("Software\Microsoft\Exchange\Client\Extensions\Disabled")
+                Microsoft.Win32.Registry.LocalMachine.DeleteSubKey(ECEDISABLED)
             Catch ex As Exception
             End Try
         Else
             Try
                 If g_blnCurrentUser Then
-                    Microsoft.Win32.Registry.CurrentUser.DeleteSubKey("Software\Microsoft\Exchange\Client\Extensions\Disabled")
+                    Microsoft.Win32.Registry.CurrentUser.DeleteSubKey(ECEDISABLED)
                 Else
-                    Microsoft.Win32.Registry.Users.DeleteSubKey(g_strUserSID & "\Software\Microsoft\Exchange\Client\Extensions\Disabled")
+                    Microsoft.Win32.Registry.Users.DeleteSubKey(g_strUserSID & "\" & ECEDISABLED)
                 End If
             Catch ex As Exception
             End Try
@@ -508,9 +508,9 @@ Private Function ChangeExtensionToAllUsers(ByVal objListItem As ListViewItem) As
 
     Dim strPathAll As String
     If objListItem.Checked = False Then
-        strPathAll = "Software\Microsoft\Exchange\Client\Extensions\Disabled"
+        strPathAll = ECEDISABLED
     Else
-        strPathAll = "Software\Microsoft\Exchange\Client\Extensions"
+        strPathAll = ECEENABLED
     End If
 
     'open current user Extension key: writable -> deleting later possible
@@ -592,15 +592,15 @@ Private Function ChangeExtensionToAllUsers(ByVal objListItem As ListViewItem) As
     If objListItem.Checked = False And objKeyCurrent.ValueCount = 0 Then
         If objListItem.ForeColor = Color.Green Then
             Try
-                Microsoft.Win32.Registry.LocalMachine.DeleteSubKey("Software\Microsoft\Exchange\Client\Extensions\Disabled")
+                Microsoft.Win32.Registry.LocalMachine.DeleteSubKey(ECEDISABLED)
             Catch ex As Exception
             End Try
         Else
             Try
                 If g_blnCurrentUser Then
-                    Microsoft.Win32.Registry.CurrentUser.DeleteSubKey("Software\Microsoft\Exchange\Client\Extensions\Disabled")
+                    Microsoft.Win32.Registry.CurrentUser.DeleteSubKey(ECEDISABLED)
                 Else
-                    Microsoft.Win32.Registry.Users.DeleteSubKey(g_strUserSID & "\Software\Microsoft\Exchange\Client\Extensions\Disabled")
+                    Microsoft.Win32.Registry.Users.DeleteSubKey(g_strUserSID & "\" & ECEDISABLED)
                 End If
             Catch ex As Exception
             End Try

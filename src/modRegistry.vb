@@ -65,9 +65,9 @@ Module modRegistry
             ' Extensions listed from the Disabled subkey carry "Disabled", in any case, in the fourth
             ' column. InStr returns 0 when it is absent.
             If InStr(1, objListItem.SubItems(3).Text, "Disabled", CompareMethod.Text) = 0 Then
-                strResult &= "Software\Microsoft\Exchange\Client\Extensions"
+                strResult &= ECEENABLED
             Else
-                strResult &= "Software\Microsoft\Exchange\Client\Extensions\Disabled"
+                strResult &= ECEDISABLED
             End If
         Else
             'Add-In

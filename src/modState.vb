@@ -421,15 +421,15 @@ Module modState
         Try
             If frmMain.ListView.Items(ListItem).ForeColor = Color.Red Then
                 '//  Exchange runs
-                regKey = Registry.LocalMachine.OpenSubKey("Software\Microsoft\Exchange\Client\Extensions", True)
+                regKey = Registry.LocalMachine.OpenSubKey(ECEENABLED, True)
             Else
                 If g_blnCurrentUser Then
                     '//  Edit registry for current user (Exchange is not running)
-                    regKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Exchange\Client\Extensions", True)
+                    regKey = Registry.CurrentUser.OpenSubKey(ECEENABLED, True)
                 Else
                     '//  Edit registry for other user
                     '//  As an administrator you can use this if UAC is disabled or user is logged on
-                    regKey = Registry.Users.OpenSubKey(g_strUserSID & "\Software\Microsoft\Exchange\Client\Extensions", True)
+                    regKey = Registry.Users.OpenSubKey(g_strUserSID & "\" & ECEENABLED, True)
                 End If
             End If
         Catch ex As Exception
@@ -459,7 +459,7 @@ Module modState
 
                     ' SubItems(3) holds the key the value currently lives in and is kept in step
                     ' with every move.
-                    frmMain.ListView.Items(ListItem).SubItems(3).Text = "Software\Microsoft\Exchange\Client\Extensions"
+                    frmMain.ListView.Items(ListItem).SubItems(3).Text = ECEENABLED
 
                     GoTo Close
 
@@ -471,14 +471,14 @@ Module modState
             Try
                 If frmMain.ListView.Items(ListItem).ForeColor = Color.Red Then
                     '//  Exchange runs
-                    regDisabled = Registry.LocalMachine.OpenSubKey("Software\Microsoft\Exchange\Client\Extensions\Disabled", True)
+                    regDisabled = Registry.LocalMachine.OpenSubKey(ECEDISABLED, True)
                 Else
                     If g_blnCurrentUser Then
                         '//  Edit registry for current user (Exchange is not running)
-                        regDisabled = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Exchange\Client\Extensions\Disabled", True)
+                        regDisabled = Registry.CurrentUser.OpenSubKey(ECEDISABLED, True)
                     Else
                         '//  Edit registry for other user
-                        regDisabled = Registry.Users.OpenSubKey(g_strUserSID & "\Software\Microsoft\Exchange\Client\Extensions\Disabled", True)
+                        regDisabled = Registry.Users.OpenSubKey(g_strUserSID & "\" & ECEDISABLED, True)
                     End If
                 End If
             Catch ex As Exception
@@ -549,7 +549,7 @@ Module modState
                             regDisabled.DeleteValue(strPath)
 
                             '//  Update ListView
-                            frmMain.ListView.Items(ListItem).SubItems(3).Text = "Software\Microsoft\Exchange\Client\Extensions"
+                            frmMain.ListView.Items(ListItem).SubItems(3).Text = ECEENABLED
 
                             '//  Delete disabled key if empty
                             If regDisabled.ValueCount = 0 Then
@@ -558,16 +558,16 @@ Module modState
                                 ' the key in place.
                                 If frmMain.ListView.Items(ListItem).ForeColor = Color.Red Then
                                     Try
-                                        Registry.LocalMachine.DeleteSubKey("Software\Microsoft\Exchange\Client\Extensions\Disabled")
+                                        Registry.LocalMachine.DeleteSubKey(ECEDISABLED)
                                     Catch ex As Exception
                                         '//  If it fails, then the key is not empty!
                                     End Try
                                 Else
                                     Try
                                         If g_blnCurrentUser Then
-                                            Registry.CurrentUser.DeleteSubKey("Software\Microsoft\Exchange\Client\Extensions\Disabled")
+                                            Registry.CurrentUser.DeleteSubKey(ECEDISABLED)
                                         Else
-                                            Registry.Users.DeleteSubKey(g_strUserSID & "\Software\Microsoft\Exchange\Client\Extensions\Disabled")
+                                            Registry.Users.DeleteSubKey(g_strUserSID & "\" & ECEDISABLED)
                                         End If
                                     Catch ex As Exception
                                         '//  If it fails, then the key is not empty!
@@ -628,15 +628,15 @@ Close:
         Try
             If frmMain.ListView.Items(ListItem).ForeColor = Color.Red Then
                 '//  Exchange runs
-                regKey = Registry.LocalMachine.OpenSubKey("Software\Microsoft\Exchange\Client\Extensions", True)
+                regKey = Registry.LocalMachine.OpenSubKey(ECEENABLED, True)
             Else
                 If g_blnCurrentUser Then
                     '//  Edit registry for current user (Exchange is not running)
-                    regKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Exchange\Client\Extensions", True)
+                    regKey = Registry.CurrentUser.OpenSubKey(ECEENABLED, True)
                 Else
                     '//  Edit registry for other user
                     '//  As an administrator you can use this if UAC is disabled or user is logged on
-                    regKey = Registry.Users.OpenSubKey(g_strUserSID & "\Software\Microsoft\Exchange\Client\Extensions", True)
+                    regKey = Registry.Users.OpenSubKey(g_strUserSID & "\" & ECEENABLED, True)
                 End If
             End If
         Catch ex As Exception
@@ -659,15 +659,15 @@ Close:
             Try
                 If frmMain.ListView.Items(ListItem).ForeColor = Color.Red Then
                     '//  Exchange runs
-                    regDisabled = Registry.LocalMachine.OpenSubKey("Software\Microsoft\Exchange\Client\Extensions\Disabled", True)
+                    regDisabled = Registry.LocalMachine.OpenSubKey(ECEDISABLED, True)
                 Else
                     If g_blnCurrentUser Then
                         '//  Edit registry for current user (Exchange is not running)
-                        regDisabled = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Exchange\Client\Extensions\Disabled", True)
+                        regDisabled = Registry.CurrentUser.OpenSubKey(ECEDISABLED, True)
                     Else
                         '//  Edit registry for other user
                         '//  As an administrator you can use this if UAC is disabled or user is logged on
-                        regDisabled = Registry.Users.OpenSubKey(g_strUserSID & "\Software\Microsoft\Exchange\Client\Extensions\Disabled", True)
+                        regDisabled = Registry.Users.OpenSubKey(g_strUserSID & "\" & ECEDISABLED, True)
                     End If
                 End If
             Catch ex As Exception
@@ -683,7 +683,7 @@ Close:
 
                     ' Already disabled: any leftover copy in the enabled key is removed. True is
                     ' returned whether or not that delete succeeds.
-                    frmMain.ListView.Items(ListItem).SubItems(3).Text = "Software\Microsoft\Exchange\Client\Extensions\Disabled"
+                    frmMain.ListView.Items(ListItem).SubItems(3).Text = ECEDISABLED
 
                     '//  Delete value from registry
                     Try
@@ -703,15 +703,15 @@ Close:
                 Try
                     If frmMain.ListView.Items(ListItem).ForeColor = Color.Red Then
                         '//  Exchange runs
-                        regDisabled = Registry.LocalMachine.CreateSubKey("Software\Microsoft\Exchange\Client\Extensions\Disabled")
+                        regDisabled = Registry.LocalMachine.CreateSubKey(ECEDISABLED)
                     Else
                         If g_blnCurrentUser Then
                             '//  Edit registry for current user (Exchange is not running)
-                            regDisabled = Registry.CurrentUser.CreateSubKey("Software\Microsoft\Exchange\Client\Extensions\Disabled")
+                            regDisabled = Registry.CurrentUser.CreateSubKey(ECEDISABLED)
                         Else
                             '//  Edit registry for other user
                             '//  As an administrator you can use this if UAC is disabled or user is logged on
-                            regDisabled = Registry.Users.CreateSubKey(g_strUserSID & "\Software\Microsoft\Exchange\Client\Extensions\Disabled")
+                            regDisabled = Registry.Users.CreateSubKey(g_strUserSID & "\" & ECEDISABLED)
                         End If
                     End If
                 Catch ex As Exception
@@ -759,7 +759,7 @@ Close:
                     Catch ex As Exception
                         '//  Update ListView
                         blnReturn = True
-                        frmMain.ListView.Items(ListItem).SubItems(3).Text = "Software\Microsoft\Exchange\Client\Extensions\Disabled"
+                        frmMain.ListView.Items(ListItem).SubItems(3).Text = ECEDISABLED
                     End Try
 
                 End If
