@@ -1,6 +1,6 @@
 Imports System.Security.Principal
 
-''' <summary>J7 properties, J8 open registry, J9 delete, J10 2010 fix, J12 clean up, J19 security warning, J21 mode label.</summary>
+''' <summary>Properties, open registry, delete, 2010 fix, clean up, security warning, mode label.</summary>
 Public Class EntryTests
     Inherits ProgramTest
 
@@ -45,7 +45,7 @@ Public Class EntryTests
     End Sub
 
     <Test>
-    Public Sub J7_PropertiesShowTheEntryCopyItAndKeepTheirPlace()
+    Public Sub PropertiesShowTheEntryCopyItAndKeepTheirPlace()
         SeedAddIn(Registry.CurrentUser, "Excel", "Demo.Connect", "Demo", 3)
         Dim dll As String = Local(GetUserPath(Environment.UserName)) & "/demo.dll"
         File.WriteAllBytes(dll, New Byte(2999) {})
@@ -84,7 +84,7 @@ Public Class EntryTests
     End Sub
 
     <Test>
-    Public Sub J8_OpenRegistryPointsRegeditAtTheEntry()
+    Public Sub OpenRegistryPointsRegeditAtTheEntry()
         SeedAddIn(Registry.CurrentUser, "Excel", "Demo.Connect", "Demo", 3)
         Dim main As frmMain = StartMain()
         Item(main, "Demo").Selected = True
@@ -99,7 +99,7 @@ Public Class EntryTests
     End Sub
 
     <Test>
-    Public Sub J7_J8_DisabledEceShowsItsFileAndOpensItsOwnKey()
+    Public Sub DisabledEceShowsItsFileAndOpensItsOwnKey()
         Dim dll As String = Local(GetUserPath(Environment.UserName)) & "/off.dll"
         File.WriteAllBytes(dll, New Byte(2999) {})
         SeedEce(Registry.CurrentUser, "On", "4.0;" & dll & ";1", True)
@@ -120,7 +120,7 @@ Public Class EntryTests
     End Sub
 
     <Test>
-    Public Sub J9_DeleteAfterConfirmationAndRefreshCounts()
+    Public Sub DeleteAfterConfirmationAndRefreshCounts()
         SeedAddIn(Registry.LocalMachine, "Excel", "Red.AddIn", "Red", 3)
         SeedAddIn(Registry.CurrentUser, "Excel", "Green.AddIn", "Green", 3)
         Dim main As frmMain = StartMain()
@@ -170,7 +170,7 @@ Public Class EntryTests
     End Sub
 
     <Test>
-    Public Sub J10_Fix2010SetsAndRemovesRequireShutdownNotification()
+    Public Sub Fix2010SetsAndRemovesRequireShutdownNotification()
         SeedAddIn(Registry.CurrentUser, "Excel", "Demo.Connect", "Demo", 3)
         Dim main As frmMain = StartMain()
         Item(main, "Demo").Selected = True
@@ -203,7 +203,7 @@ Public Class EntryTests
     End Sub
 
     <Test>
-    Public Sub J12_CleanUpDeletesTheSelectedEntries()
+    Public Sub CleanUpDeletesTheSelectedEntries()
         SeedAddIn(Registry.CurrentUser, "Excel", "NoPath.AddIn", "NoPath", 3)
         SeedAddIn(Registry.CurrentUser, "Excel", "Fine.AddIn", "Fine", 3)
         Dim dll As String = Local(GetUserPath(Environment.UserName)) & "/fine.dll"
@@ -260,7 +260,7 @@ Public Class EntryTests
     End Sub
 
     <Test>
-    Public Sub J19_WarningIconAndDoubleClickResetSecurity()
+    Public Sub WarningIconAndDoubleClickResetSecurity()
         InstallOutlook()
         Using k As RegistryKey = Registry.CurrentUser.CreateSubKey(SECURITY)
             k.SetValue("Level", 1, RegistryValueKind.DWord)
@@ -304,7 +304,7 @@ Public Class EntryTests
     End Sub
 
     <Test>
-    Public Sub J21_ModeLabelExplainsAdminOrUserMode()
+    Public Sub ModeLabelExplainsAdminOrUserMode()
         Dim main As frmMain = StartMain()
         main.ToolStripLabelMode.PerformClick()
         NotAdmin()

@@ -1,4 +1,4 @@
-''' <summary>J3 filters, J4 one check box, J5 all at once, J6 kind of installation, J22 menus, double click, Escape.</summary>
+''' <summary>Filters, one check box, all at once, kind of installation, menus, double click, Escape.</summary>
 Public Class ListTests
     Inherits ProgramTest
 
@@ -58,7 +58,7 @@ Public Class ListTests
     End Function
 
     <Test>
-    Public Sub J3_FilterChoicesComeBackAtNextStartResetAndRefreshKeepSelection()
+    Public Sub FilterChoicesComeBackAtNextStartResetAndRefreshKeepSelection()
         SeedAddIn(Registry.LocalMachine, "Excel", "All.On", "All On", 3)
         SeedAddIn(Registry.LocalMachine, "Word", "All.Word", "All Word", 0)
         SeedUser("daemon", Sub(h)
@@ -123,7 +123,7 @@ Public Class ListTests
     End Sub
 
     <Test>
-    Public Sub J4_CheckBoxSwitchesAddInAndEceAndAFailedChangePutsTheBoxBack()
+    Public Sub CheckBoxSwitchesAddInAndEceAndAFailedChangePutsTheBoxBack()
         SeedAddIn(Registry.CurrentUser, "Excel", "A.On", "A On", 3)
         SeedEce(Registry.CurrentUser, "Ece", "ece.dll", True)
         SaveSetting("Program", "Office") ' with ECE the stored default "Outlook" shows only them
@@ -173,7 +173,7 @@ Public Class ListTests
     End Sub
 
     <Test>
-    Public Sub J5_ActivateAllAndDeactivateAll()
+    Public Sub ActivateAllAndDeactivateAll()
         SeedAddIn(Registry.LocalMachine, "Excel", "A", "A", 0)
         SeedAddIn(Registry.CurrentUser, "Excel", "B", "B", 3)
         SeedEce(Registry.CurrentUser, "C", "c.dll", False)
@@ -211,7 +211,7 @@ Public Class ListTests
     End Sub
 
     <Test>
-    Public Sub J6_MovesTheSelectedAddInBetweenAllUsersAndTheSelectedUsersHive()
+    Public Sub MovesTheSelectedAddInBetweenAllUsersAndTheSelectedUsersHive()
         SeedAddIn(Registry.LocalMachine, "Excel", "Move.Me", "Move Me", 3)
         Dim main As frmMain = StartMain()
         main.ToolStripComboBoxUsers.SelectedItem = "daemon"
@@ -257,7 +257,7 @@ Public Class ListTests
     End Sub
 
     <Test>
-    Public Sub J22_RightClickMenusAndDoubleClickRunTheirActions()
+    Public Sub RightClickMenusAndDoubleClickRunTheirActions()
         SeedAddIn(Registry.CurrentUser, "Excel", "A.On", "A On", 3)
         SaveSetting("SettingsDialogDoubleClickAction", "2")
         Dim main As frmMain = StartMain()

@@ -1,9 +1,9 @@
-''' <summary>J1 start and list, J2 terms of use.</summary>
+''' <summary>Start and list, terms of use.</summary>
 Public Class StartTests
     Inherits ProgramTest
 
     <Test>
-    Public Sub J1_ListsAllUsersRedAndSelectedUserGreenByProgram()
+    Public Sub ListsAllUsersRedAndSelectedUserGreenByProgram()
         SeedAddIn(Registry.LocalMachine, "Outlook", "Demo.Connect", "Demo", 3)
         SeedAddIn(Registry.CurrentUser, "Excel", "Calc.Tools", "Calc Tools", 2)
 
@@ -22,7 +22,7 @@ Public Class StartTests
     End Sub
 
     <Test>
-    Public Sub J2_AcceptStoresLicenseAndTheProgramGoesOn()
+    Public Sub AcceptStoresLicenseAndTheProgramGoesOn()
         Dim text As String = ""
         Answer(Sub(f)
                    text = DirectCast(f, frmInfo).TextBoxInfo.Text
@@ -39,7 +39,7 @@ Public Class StartTests
     End Sub
 
     <Test>
-    Public Sub J2_DeclineEndsTheProgram()
+    Public Sub DeclineEndsTheProgram()
         Answer(Sub(f) DirectCast(f, frmInfo).ButtonDecline.PerformClick())
         Dim main As frmMain = Global.AddInManager.My.MyProject.Forms.frmMain
         main.Show()
@@ -50,7 +50,7 @@ Public Class StartTests
     End Sub
 
     <Test>
-    Public Sub J2_InfoButtonShowsTheTermsAgainAndWithCtrlComputerAndUser()
+    Public Sub InfoButtonShowsTheTermsAgainAndWithCtrlComputerAndUser()
         Dim main As frmMain = StartMain()
         Answer(Sub(f) DirectCast(f, frmInfo).ButtonAccept.PerformClick())
         main.ToolStripButtonInfo.PerformClick()

@@ -1,7 +1,7 @@
 Imports System.Reflection
 
-''' <summary>J11 copy to other users, J13 add-in list, J14 states file, J15 extend.dat, J16 restore registry,
-''' J17 settings, J18 switch user, J20 web pages.</summary>
+''' <summary>Copy to other users, add-in list, states file, extend.dat, restore registry,
+''' settings, switch user, web pages.</summary>
 Public Class UserTests
     Inherits ProgramTest
 
@@ -27,7 +27,7 @@ Public Class UserTests
     End Function
 
     <Test>
-    Public Sub J11_CopiesSelectionIntoCheckedUsersHiveAndLogsIt()
+    Public Sub CopiesSelectionIntoCheckedUsersHiveAndLogsIt()
         SeedAddIn(Registry.CurrentUser, "Excel", "Calc.Tools", "Calc Tools", 3)
         SaveSetting("SelectedUser", SidOf("daemon"))
         File.Delete("/AddInManagerLogFile.txt")
@@ -60,7 +60,7 @@ Public Class UserTests
     End Sub
 
     <Test>
-    Public Sub J11_CopiesAnAllUsersAddInWhileAnotherUserIsSelected()
+    Public Sub CopiesAnAllUsersAddInWhileAnotherUserIsSelected()
         SeedAddIn(Registry.LocalMachine, "Excel", "Shared.Tool", "Shared Tool", 3)
         SaveSetting("SelectedUser", SidOf("nobody"))
         Dim main As frmMain = Start()
@@ -79,7 +79,7 @@ Public Class UserTests
     End Sub
 
     <Test>
-    Public Sub J11_LogShownDeletedWithCtrlAndTodaysBackupRestored()
+    Public Sub LogShownDeletedWithCtrlAndTodaysBackupRestored()
         SeedAddIn(Registry.CurrentUser, "Excel", "Calc.Tools", "Calc Tools", 3)
         SaveSetting("SelectedUser", "_all_")
         Dim main As frmMain = Start()
@@ -106,7 +106,7 @@ Public Class UserTests
     End Sub
 
     <Test>
-    Public Sub J11_CopyNeedsUsersAndSelection()
+    Public Sub CopyNeedsUsersAndSelection()
         SeedAddIn(Registry.CurrentUser, "Excel", "Calc.Tools", "Calc Tools", 3)
         Dim main As frmMain = Start()
         main.ToolStripButtonCopy.PerformClick()
@@ -122,7 +122,7 @@ Public Class UserTests
     End Sub
 
     <Test>
-    Public Sub J13_TextListOnTheDesktopAndMailKindsOffWithoutOutlook()
+    Public Sub TextListOnTheDesktopAndMailKindsOffWithoutOutlook()
         SeedAddIn(Registry.LocalMachine, "Excel", "Shared.Tool", "Shared Tool", 3)
         Dim list As String = Local(Environment.GetFolderPath(Environment.SpecialFolder.Desktop)) & "/Add-Ins.txt"
         Dim main As frmMain = Start()
@@ -143,7 +143,7 @@ Public Class UserTests
     End Sub
 
     <Test>
-    Public Sub J13_MailsTheListThroughTheRunningOutlook()
+    Public Sub MailsTheListThroughTheRunningOutlook()
         SeedAddIn(Registry.LocalMachine, "Excel", "Shared.Tool", "Shared Tool", 3)
         Dim list As String = Environment.GetFolderPath(Environment.SpecialFolder.Desktop) & "\Add-Ins.txt"
         Dim main As frmMain = Start()
@@ -174,7 +174,7 @@ Public Class UserTests
     End Sub
 
     <Test>
-    Public Sub J14_SavesTheViewsStatesAndRestoresThem()
+    Public Sub SavesTheViewsStatesAndRestoresThem()
         SeedAddIn(Registry.LocalMachine, "Excel", "Shared.Tool", "Shared Tool", 3)
         SeedAddIn(Registry.CurrentUser, "Excel", "Calc.Tools", "Calc Tools", 2)
         Dim file As String = Environment.GetEnvironmentVariable("HOME") & "/states.txt"
@@ -194,7 +194,7 @@ Public Class UserTests
     End Sub
 
     <Test>
-    Public Sub J14_RestoreReportsUnmatchedMalformedAndMissingEntriesSaveAnUnwritablePlace()
+    Public Sub RestoreReportsUnmatchedMalformedAndMissingEntriesSaveAnUnwritablePlace()
         SeedAddIn(Registry.CurrentUser, "Excel", "Calc.Tools", "Calc Tools", 2)
         Dim file As String = Environment.GetEnvironmentVariable("HOME") & "/states.txt"
         Dim main As frmMain = Start()
@@ -214,7 +214,7 @@ Public Class UserTests
     End Sub
 
     <Test>
-    Public Sub J15_DeletesExtendDatOrSaysWhyNotAndOffersTheFolder()
+    Public Sub DeletesExtendDatOrSaysWhyNotAndOffersTheFolder()
         Dim folder As String = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "/Microsoft/Outlook"
         Directory.CreateDirectory(folder)
         File.WriteAllText(folder & "/extend.dat", "")
@@ -238,7 +238,7 @@ Public Class UserTests
     End Sub
 
     <Test>
-    Public Sub J16_RestoresChosenBackupAndRefusesLiveHive()
+    Public Sub RestoresChosenBackupAndRefusesLiveHive()
         Dim p As String = Profile("daemon")
         Dim trash As String = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "/Trash/files/NTUSER-OLD.DAT"
         File.Delete(trash)
@@ -260,7 +260,7 @@ Public Class UserTests
     End Sub
 
     <Test>
-    Public Sub J17_EachChoiceIsStoredAndTheLanguageRebuildsTheTexts()
+    Public Sub EachChoiceIsStoredAndTheLanguageRebuildsTheTexts()
         SeedAddIn(Registry.LocalMachine, "Excel", "Zed.Tool", "Zed", 3)
         SeedAddIn(Registry.CurrentUser, "Excel", "Alpha.Tool", "Alpha", 3)
         SaveSetting("SettingsDialogTopMost", "False")
@@ -291,7 +291,7 @@ Public Class UserTests
     End Sub
 
     <Test>
-    Public Sub J17_StoragePlaceMovesAllSettingsIntoTheIniAndBack()
+    Public Sub StoragePlaceMovesAllSettingsIntoTheIniAndBack()
         Dim ini As String = Local(GetIniFile())
         Dim main As frmMain = Start()
         Try
@@ -326,7 +326,7 @@ Public Class UserTests
     End Sub
 
     <Test>
-    Public Sub J17_ReopenedDialogListsEachChoiceOnce()
+    Public Sub ReopenedDialogListsEachChoiceOnce()
         Dim main As frmMain = Start()
         Dim counts As New List(Of Integer)
         For i As Integer = 1 To 2
@@ -341,7 +341,7 @@ Public Class UserTests
     End Sub
 
     <Test>
-    Public Sub J18_SwitchUserLoadsTheirHiveUnloadsThePreviousAndAtExit()
+    Public Sub SwitchUserLoadsTheirHiveUnloadsThePreviousAndAtExit()
         SeedAddIn(Registry.LocalMachine, "Excel", "Shared.Tool", "Shared Tool", 3)
         SeedUser("daemon", Sub(hive)
                                SeedAddIn(hive, "Excel", "Daemon.Tool", "Daemon Tool", 2)
@@ -362,7 +362,7 @@ Public Class UserTests
     End Sub
 
     <Test>
-    Public Sub J18_DamagedHiveShowsItCannotLoad()
+    Public Sub DamagedHiveShowsItCannotLoad()
         File.WriteAllText(Profile("nobody") & "/NTUSER.DAT", "damaged")
         SaveSetting("SettingsDialogDebug", "True")
         Dim main As frmMain = Start()
@@ -374,7 +374,7 @@ Public Class UserTests
     End Sub
 
     <Test>
-    Public Sub J20_HelpUpdateAndLinkHandTheirAddressesToTheBrowser()
+    Public Sub HelpUpdateAndLinkHandTheirAddressesToTheBrowser()
         ' An opener first on PATH that writes down each address it is handed.
         Dim opener As String = Path.Combine(Path.GetTempPath(), "opener" & Process.GetCurrentProcess().Id)
         Dim got As String = opener & "/got"
